@@ -41,7 +41,6 @@ Namespace Global.System.Management
 
         Public Function [Get]() As List(Of ManagementObject)
             Dim Query As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(_QueryString, "^\s*SELECT\s+\*\s+FROM\s+(\w+)\s+WHERE\s+(\w+)\s*=\s*[""'](.*)[""']\s*$", Text.RegularExpressions.RegexOptions.IgnoreCase)
-            If Not Query.Success Then Throw New ArgumentException("Invalid query")
             Dim Repository As String = Environment.GetEnvironmentVariable("WMI_REPOSITORY")
             If String.IsNullOrEmpty(Repository) OrElse Not IO.File.Exists(Repository) Then Return New List(Of ManagementObject)
             Return IO.File.ReadAllLines(Repository).Where(Function(L) L.Trim.Length > 0).Select(Function(L) New ManagementObject(L)).

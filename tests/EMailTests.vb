@@ -9,8 +9,7 @@ Public Class EMailTests
 
     <Fact>
     Public Sub SendsThroughServer()
-        Dim Folder As String = Path.Combine(Path.GetTempPath(), "sydadex" & Guid.NewGuid.ToString("N"))
-        Directory.CreateDirectory(Folder)
+        Dim Folder As String = ProcessesTests.NewFolder()
         Dim Allegato As String = Path.Combine(Folder, "nota.txt")
         File.WriteAllText(Allegato, "allegato")
         Dim Logo As String = Path.Combine(Folder, "logo.png")
@@ -44,10 +43,11 @@ Public Class EMailTests
             End Using
         End Using
 
-        Dim Libero As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        Libero.Start()
-        Dim Porta As Integer = CType(Libero.LocalEndpoint, Net.IPEndPoint).Port
-        Libero.Stop()
+        ' The port of a server already stopped: nothing listens there.
+        Dim Porta As Integer
+        Using Fermo As New SmtpTestServer
+            Porta = Fermo.Port
+        End Using
         Assert.False(New EMail(New EMail.SMTPSrvParams With {.Address = "127.0.0.1", .Port = Porta}).Send("da@example.it", "a@example.it", "X", "Y"))
     End Sub
 

@@ -7,7 +7,7 @@ Imports Xunit
 
 Public Class ProcessesTests
 
-    Private Shared Function NewFolder() As String
+    Friend Shared Function NewFolder() As String
         Dim Folder As String = Path.Combine(Path.GetTempPath(), "sydadex" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(Folder)
         Return Folder
