@@ -173,7 +173,7 @@ Public Module eEMail
     ''' Controlla se e una EMail valida
     ''' </summary>
     Public Function EMailAddressISOK(IndirizzoMail As String) As Boolean
-        Dim Mail_pattern As New System.Text.RegularExpressions.Regex("^[a-zA-Z][\w\.-]*[a-zA-Z0-9]@[a-zA-Z0-9][\w\.-]*[a-zA-Z0-9]\.[a-zA-Z][a-zA-Z\.]*")
+        Dim Mail_pattern As New System.Text.RegularExpressions.Regex("^[a-zA-Z]([\w\.-]*[a-zA-Z0-9])?@[a-zA-Z0-9][\w\.-]*[a-zA-Z0-9]\.[a-zA-Z][a-zA-Z\.]*$")
         Return Mail_pattern.IsMatch(IndirizzoMail)
     End Function
 

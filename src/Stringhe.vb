@@ -434,7 +434,7 @@ Public Class Stringhe
 
         Dim EMailAddressMask As String
 
-        EMailAddressMask = "([a-zA-Z0-9_\-\.]+)@((\[[0-9]{1,3}\.[0-9]{1,3}\.[0-9]{1,3}\.)|(([a-zA-Z0-9\-]+\.)+))([a-zA-Z]{2,4}|[0-9]{1,3})"
+        EMailAddressMask = "^([a-zA-Z0-9_\-\.]+)@((\[[0-9]{1,3}\.[0-9]{1,3}\.[0-9]{1,3}\.)|(([a-zA-Z0-9\-]+\.)+))([a-zA-Z]{2,}|[0-9]{1,3})\]?$"
 
         Return Regex.IsMatch(IndirizzoEMail, EMailAddressMask, RegexOptions.IgnoreCase)
 

@@ -195,7 +195,7 @@ Public Module extStringhe
       Return Not Required
     End If
 
-    Dim pattern As String = "([a-zA-Z0-9_\-\.]+)@((\[[0-9]{1,3}\.[0-9]{1,3}\.[0-9]{1,3}\.)|(([a-zA-Z0-9\-]+\.)+))([a-zA-Z]{2,4}|[0-9]{1,3})"
+    Dim pattern As String = "^([a-zA-Z0-9_\-\.]+)@((\[[0-9]{1,3}\.[0-9]{1,3}\.[0-9]{1,3}\.)|(([a-zA-Z0-9\-]+\.)+))([a-zA-Z]{2,}|[0-9]{1,3})\]?$"
     Return Regex.IsMatch(IndirizzoEMail, pattern, RegexOptions.IgnoreCase)
   End Function
 

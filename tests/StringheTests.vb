@@ -52,6 +52,8 @@ Public Class StringheTests
     Public Sub EMailAddress()
         Assert.True(Stringhe.EMailAddressISOK("mario.rossi@example.it", True))
         Assert.False(Stringhe.EMailAddressISOK("mario.rossi", True))
+        Assert.False(Stringhe.EMailAddressISOK(" mario.rossi@example.it", True))
+        Assert.False(Stringhe.EMailAddressISOK("mario.rossi@example.it xyz", True))
         Assert.True(Stringhe.EMailAddressISOK(""))
         Assert.False(Stringhe.EMailAddressISOK("", True))
         Assert.True("mario@example.it".EMailAddressISOK)
