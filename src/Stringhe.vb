@@ -465,15 +465,17 @@ Public Class Stringhe
 
         Dim result As String = String.Empty
 
+        Dim Segno As String = If(NumToConvert < 0, "-", String.Empty)
+
         Do While NumToConvert <> 0
 
-            result = Digits.Substring(NumToConvert Mod 36, 1) + result
+            result = Digits.Substring(Math.Abs(NumToConvert Mod 36), 1) + result
 
             NumToConvert = NumToConvert \ 36
 
         Loop
 
-        Return result
+        Return Segno + result
 
     End Function
 
@@ -485,15 +487,17 @@ Public Class Stringhe
 
         Dim result As String = String.Empty
 
+        Dim Segno As String = If(NumToConvert < 0, "-", String.Empty)
+
         Do While NumToConvert <> 0
 
-            result = Digits.Substring(CInt(NumToConvert Mod 36), 1) + result
+            result = Digits.Substring(CInt(Math.Abs(NumToConvert Mod 36)), 1) + result
 
             NumToConvert = NumToConvert \ 36
 
         Loop
 
-        Return result
+        Return Segno + result
 
     End Function
 

@@ -247,11 +247,12 @@ Public Module extStringhe
       Return "0"
     End If
     Dim strValue As String = String.Empty
+    Dim strSign As String = If(NumToConvert < 0, "-", String.Empty)
     Do While NumToConvert <> 0
-      strValue = _strAlphabet.Substring(CType(NumToConvert Mod 36, Integer), 1) & strValue
+      strValue = _strAlphabet.Substring(CType(Math.Abs(NumToConvert Mod 36), Integer), 1) & strValue
       NumToConvert = NumToConvert \ 36
     Loop
-    Return strValue
+    Return strSign & strValue
   End Function
 
   ''' <summary>
@@ -265,11 +266,12 @@ Public Module extStringhe
       Return "0"
     End If
     Dim strValue As String = String.Empty
+    Dim strSign As String = If(NumToConvert < 0, "-", String.Empty)
     Do While NumToConvert <> 0
-      strValue = _strAlphabet.Substring(CType(NumToConvert Mod 36, Integer), 1) & strValue
+      strValue = _strAlphabet.Substring(CType(Math.Abs(NumToConvert Mod 36), Integer), 1) & strValue
       NumToConvert = NumToConvert \ 36
     Loop
-    Return strValue
+    Return strSign & strValue
   End Function
 
   ''' <summary>
@@ -297,11 +299,12 @@ Public Module extStringhe
     End If
 
     Dim strValue As String = String.Empty
+    Dim strSign As String = If(bigValue < 0, "-", String.Empty)
     Do While bigValue <> 0
-      strValue = _strAlphabet.Substring(CInt(bigValue Mod 36), 1) & strValue
+      strValue = _strAlphabet.Substring(CInt(Numerics.BigInteger.Abs(bigValue Mod 36)), 1) & strValue
       bigValue = Numerics.BigInteger.Divide(bigValue, 36)
     Loop
-    Return strValue
+    Return strSign & strValue
   End Function
 
   ''' <summary>
