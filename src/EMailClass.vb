@@ -118,16 +118,17 @@ Public Class EMail
             Message.Body = BodyBuilder.ToMessageBody()
 
             'Apre la connessione e invia il messaggio
-            Dim ClientService As New MailKit.Net.Smtp.SmtpClient()
-            ClientService.ServerCertificateValidationCallback = AddressOf AcceptAllCertifications
-            ClientService.Connect(_SMTPSrvParams.Address, _SMTPSrvParams.Port, MailKit.Security.SecureSocketOptions.Auto)
-            ' Login is attempted on every send, so the server must accept the configured user
-            ' and password.
-            ClientService.Authenticate(_SMTPSrvParams.UserName, _SMTPSrvParams.UserPwd)
+            Using ClientService As New MailKit.Net.Smtp.SmtpClient()
+                ClientService.ServerCertificateValidationCallback = AddressOf AcceptAllCertifications
+                ClientService.Connect(_SMTPSrvParams.Address, _SMTPSrvParams.Port, MailKit.Security.SecureSocketOptions.Auto)
+                ' Login is attempted on every send, so the server must accept the configured user
+                ' and password.
+                ClientService.Authenticate(_SMTPSrvParams.UserName, _SMTPSrvParams.UserPwd)
 
-            'Invia il messaggio
-            ClientService.Send(Message)
-            ClientService.Disconnect(True)
+                'Invia il messaggio
+                ClientService.Send(Message)
+                ClientService.Disconnect(True)
+            End Using
 
             Log.WriteLog(Log.LevelType.Info, Log.LoggerType.Program, String.Format("Inviata EMail Oggetto: {0} Da: {1} A: {2}", Subject, From, String.Join(",", [To])))
 
