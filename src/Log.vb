@@ -44,11 +44,10 @@ Public Class Log
             Case LoggerType.Errors : Logger = log4net.LogManager.GetLogger(LoggerErrors)
             Case Else : Logger = log4net.LogManager.GetLogger(String.Empty)
         End Select
+        Dim TextMessage As String = Newtonsoft.Json.JsonConvert.SerializeObject(Item)
         ' The NDC stack belongs to the calling thread; this push is matched by the pop at the
         ' end, so the context covers only this entry.
         If Not String.IsNullOrEmpty(NDCMessage) Then NDCPush(NDCMessage.Trim)
-
-        Dim TextMessage As String = Newtonsoft.Json.JsonConvert.SerializeObject(Item)
         If Not String.IsNullOrEmpty(LogText) Then TextMessage = LogText & ": " & TextMessage
 
         Select Case LevelType
