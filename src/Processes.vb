@@ -45,6 +45,10 @@ Public Class Processes
 
     End Function
 
+    ' Holds the Process that owns the handle returned by GetPrevInstanceHandle, so that the
+    ' handle stays open.
+    Private Shared _PrevInstance As Process
+
     ''' <summary>
     ''' GetPrevInstanceHandle
     ''' </summary>
@@ -62,6 +66,8 @@ Public Class Processes
             If Not _Process.Id = Process.Id Then
 
                 If (ExecutablePath = _Process.MainModule.FileName) Then
+
+                    _PrevInstance = _Process
 
                     Return _Process.Handle
 
@@ -105,17 +111,15 @@ Public Class Processes
 
         If File.Exists(Cmd) = True Then
 
-            Try
+            Dim CurrentDirectory As String = Directory.GetCurrentDirectory()
 
-                Dim CurrentDirectory As String = Directory.GetCurrentDirectory()
+            Try
 
                 Directory.SetCurrentDirectory(Path.GetDirectoryName(Cmd))
 
                 Log.WriteLog(Log.LevelType.Info, Log.LoggerType.Program, String.Format("Esecuzione comando: '{0}' Wait: {1} Timeout: {2}.", Cmd, Wait, Timeout), Nothing, Nothing)
 
-                Shell(String.Format("{0}{1}", Cmd, If(String.IsNullOrEmpty(CmdParams), String.Empty, String.Format(" {0}", CmdParams))), AppWinStyle, Wait, Timeout)
-
-                Directory.SetCurrentDirectory(CurrentDirectory)
+                If Shell(String.Format("{0}{1}", Cmd, If(String.IsNullOrEmpty(CmdParams), String.Empty, String.Format(" {0}", CmdParams))), AppWinStyle, Wait, Timeout) <> 0 AndAlso Wait Then Throw New TimeoutException(String.Format("Timeout di {0} ms scaduto", Timeout))
 
                 Return True
 
@@ -124,6 +128,10 @@ Public Class Processes
                 myErr = ex
 
                 If String.IsNullOrEmpty(ErrMsg) Then ErrMsg = String.Format("Errore: '{0}' durante l'esecuzione del comando '{1}'", ex.Message, Cmd)
+
+            Finally
+
+                Directory.SetCurrentDirectory(CurrentDirectory)
 
             End Try
 
@@ -232,7 +240,7 @@ Public Class Processes
 
                 'Ritorno il numero seriale
 
-                ret = diskname.GetPropertyValue("VolumeSerialNumber").ToString
+                ret = Convert.ToString(diskname.GetPropertyValue("VolumeSerialNumber"))
 
                 Exit For
 
@@ -276,7 +284,7 @@ Public Class Processes
 
                     'Aggiungo al dictionary prendendo solo la la prima occorrenza del parametro di “:”
 
-                    ret.Add(argsplitted(0).ToUpper.Trim, argsplitted(1))
+                    ret(argsplitted(0).ToUpper.Trim) = argsplitted(1)
 
                     Log.WriteLog(Log.LevelType.Info, Log.LoggerType.Program, String.Format("Parametro riga comando '{0}' Valore '{1}'", argsplitted(0).ToUpper.Trim, argsplitted(1)), Nothing, Nothing)
 
@@ -284,7 +292,7 @@ Public Class Processes
 
                     ' Il confronto che uso è Upper
 
-                    ret.Add(argsplitted(0).ToUpper.Trim, True.ToString)
+                    ret(argsplitted(0).ToUpper.Trim) = True.ToString
 
                     Log.WriteLog(Log.LevelType.Info, Log.LoggerType.Program, String.Format("Parametro riga comando '{0}'", argsplitted(0).ToUpper.Trim), Nothing, Nothing)
 
