@@ -322,7 +322,7 @@ Public Class Stringhe
                     ' S somma posizioni pari
                     ' D somma posizioni dispari
 
-                    Dim Cin = CChar(Chr((S + D) Mod 26 + Asc("A"c)))
+                    Dim Cin = Chr((S + D) Mod 26 + Asc("A"c))
 
                     If Cin = FiscalCode(15) Then
 
@@ -622,7 +622,7 @@ Public Class Stringhe
     ''' <remarks></remarks>
     Public Shared Function JSonSerialize(Of t)([Object] As t) As String
 
-        If (([Object] IsNot Nothing)) Then
+        If [Object] IsNot Nothing Then
 
             Return JsonConvert.SerializeObject([Object])
 

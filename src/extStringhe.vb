@@ -14,7 +14,7 @@ Public Module extStringhe
       Throw New ArgumentNullException(NameOf(IPAddress))
     End If
 
-    Dim _s = IPAddress.Split(CChar("."))
+    Dim _s = IPAddress.Split("."c)
     If _s Is Nothing OrElse _s.Length <> 4 Then
       Return False
     End If
@@ -52,7 +52,7 @@ Public Module extStringhe
           k -= 9
         End If
         t += j + k
-        i += CByte(2)
+        i += 2
       Loop While i <= 8
       j = (10 - (t Mod 10)) Mod 10
       If j = Integer.Parse(Right(strVatNumber, 1)) Then
@@ -98,7 +98,7 @@ Public Module extStringhe
             Else
               j += Asc(c) - Asc("A")
             End If
-            i += CByte(2)
+            i += 2
           Loop While i <= 13
           i = 0
           Do
@@ -156,7 +156,7 @@ Public Module extStringhe
               Case "Z"c
                 k += 23
             End Select
-            i += CByte(2)
+            i += 2
           Loop While i <= 14
           Return (Chr((j + k) Mod 26 + Asc("A")) = FiscalCode(15))
         Else
@@ -249,7 +249,7 @@ Public Module extStringhe
     Dim strValue As String = String.Empty
     Dim strSign As String = If(NumToConvert < 0, "-", String.Empty)
     Do While NumToConvert <> 0
-      strValue = _strAlphabet.Substring(CType(Math.Abs(NumToConvert Mod 36), Integer), 1) & strValue
+      strValue = _strAlphabet.Substring(Math.Abs(NumToConvert Mod 36), 1) & strValue
       NumToConvert = NumToConvert \ 36
     Loop
     Return strSign & strValue
