@@ -48,7 +48,7 @@ Public Class EMail
     ''' Accepts the server certificate only when validation reported no errors; any name or
     ''' chain error makes Connect fail and Send return False.
     ''' </summary>
-    Private Function AcceptAllCertifications(sender As Object, certification As X509Certificate, chain As X509Chain, sslPolicyErrors As SslPolicyErrors) As Boolean
+    Private Function ValidateServerCertificate(sender As Object, certification As X509Certificate, chain As X509Chain, sslPolicyErrors As SslPolicyErrors) As Boolean
         Return sslPolicyErrors = SslPolicyErrors.None
     End Function
 
@@ -119,7 +119,7 @@ Public Class EMail
 
             'Apre la connessione e invia il messaggio
             Using ClientService As New MailKit.Net.Smtp.SmtpClient()
-                ClientService.ServerCertificateValidationCallback = AddressOf AcceptAllCertifications
+                ClientService.ServerCertificateValidationCallback = AddressOf ValidateServerCertificate
                 ClientService.Connect(_SMTPSrvParams.Address, _SMTPSrvParams.Port, MailKit.Security.SecureSocketOptions.Auto)
                 ' Login is attempted on every send, so the server must accept the configured user
                 ' and password.
